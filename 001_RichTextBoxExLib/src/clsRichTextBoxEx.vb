@@ -38,9 +38,9 @@ Public Class clsRichTextBoxEx
   Public WriteOnly Property Keyword() As String
     Set(ByVal value As String)
 
-      Dim sKeyword As String
-      For Each sKeyword In pv_sKeyword
-        sKeyword = ""
+      Dim i As Integer
+      For i = LBound(pv_sKeyword) To UBound(pv_sKeyword)
+        pv_sKeyword(i) = ""
       Next
 
       value = Trim(value.Replace(ChrW(&H3000), " "))
