@@ -74,6 +74,10 @@ Public Class RichTextBoxExTests
 
   <Fact>
   Public Sub EmptyKeywordClearsTheWholeText()
+    ' Before any Keyword is set there is nothing to highlight.
+    box.Text = "cat and dog."
+    box.ShowKeyword()
+    Assert.Equal("...........", Marks())
     For Each sEmpty As String In New String() {"", " " & ChrW(&H3000) & " "}
       Highlight("cat and dog.", "cat dog")
       box.Keyword = sEmpty

@@ -93,7 +93,7 @@ Public Class clsRichTextBoxEx
     Dim bPhrase As Boolean
 
     ' A string of length 1 cannot be a quoted phrase. A lone quote is searched as a word.
-    If pv_sKeyword(LBound(pv_sKeyword)).Length > 1 Then
+    If Len(pv_sKeyword(LBound(pv_sKeyword))) > 1 Then
       If """" = pv_sKeyword(LBound(pv_sKeyword)).Substring(0, 1) And """" = pv_sKeyword(LBound(pv_sKeyword)).Substring(pv_sKeyword(LBound(pv_sKeyword)).Length - 1, 1) Then
         bPhrase = True
         ' The quotes are removed in place, so calling again without setting Keyword searches
