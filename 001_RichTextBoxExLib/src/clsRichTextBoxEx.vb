@@ -26,8 +26,7 @@ Public Class clsRichTextBoxEx
   Public Property AgreementWord() As Boolean
     'getter
     Get
-      Dim bRet As Boolean = pv_bAgreementWord
-      Return bRet
+      Return pv_bAgreementWord
     End Get
     'setter
     Set(ByVal value As Boolean)
